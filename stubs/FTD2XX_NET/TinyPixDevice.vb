@@ -7,11 +7,11 @@ Public Class TinyPixDevice
 
 #Region "Properties"
     Private Shared ReadOnly Header() As Byte = {&HA5, &H5A, &HA5, &H5A}
-    Public Settings() As Byte = {}
+    Private settings() As Byte = {}
     ''' <summary>
     ''' Three firmware digits, sent in this order.
     ''' </summary>
-    Public Firmware() As Byte = {1, 2, 3}
+    Private ReadOnly firmware() As Byte = {1, 2, 3}
 #End Region
 
 #Region "Answer"
@@ -25,9 +25,9 @@ Public Class TinyPixDevice
         If Checksum(request.Skip(4).Take(length + 1)) = request(5 + length) Then
             Select Case request(5)
                 Case 1 : code = &H81
-                Case 2 : code = &H82 : data = Settings
-                Case 3 : code = &H83 : Settings = request.Skip(6).Take(length - 1).ToArray()
-                Case 4 : code = &H84 : data = Firmware
+                Case 2 : code = &H82 : data = settings
+                Case 3 : code = &H83 : settings = request.Skip(6).Take(length - 1).ToArray()
+                Case 4 : code = &H84 : data = firmware
             End Select
         End If
         Dim reply As New List(Of Byte)(Header)
