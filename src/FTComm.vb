@@ -103,6 +103,7 @@ Public Class FTComm
             Dim packet As New Packet(buffer.ToArray)
             serial.Send(packet)
             Dim response As Packet = serial.Receive()
+            If IsNothing(response) OrElse response.Data.Length < 3 Then Return 0
             ' Three digit bytes form one number, so 1, 2, 3 gives 123.
             Return response.Data(0) * 100 + response.Data(1) * 10 + response.Data(2)
         End Get

@@ -56,8 +56,8 @@ Friend Class FTSerial
                 Next
                 Exit For
             End If
-            Return Nothing
         Next
+        If buffer.Count = 0 Then Return Nothing
         Dim p As New Packet(buffer.ToArray)
         RaiseEvent PacketEvent(False, p)
         ' Purge(3) clears both the receive and transmit buffers, so leftover bytes do not leak

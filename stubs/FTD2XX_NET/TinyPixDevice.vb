@@ -19,7 +19,7 @@ Public Class TinyPixDevice
     ''' Look (1), Read (2), Write (3) and Version (4) get their code plus &amp;H80; a wrong checksum
     ''' or an unknown code gets NoAck (&amp;H80).
     ''' </summary>
-    Public Function Answer(ByVal request() As Byte) As Byte()
+    Public Overridable Function Answer(ByVal request() As Byte) As Byte()
         Dim length As Integer = request(4)
         Dim code As Byte = &H80, data() As Byte = {}
         If Checksum(request.Skip(4).Take(length + 1)) = request(5 + length) Then
