@@ -42,7 +42,7 @@ Public Class FTComm
         buffer.Clear()
         buffer.AddRange(FTComm.Header)
         ' Length 1, function code 1 (Look), checksum 2 = 1 + 1.
-        buffer.AddRange(New Byte() {1, 1, 2})
+        buffer.AddRange(New Byte() {1, FunctionCode.Look, 2})
         Dim packet As New Packet(buffer.ToArray)
         serial.Send(packet)
         Dim response As Packet = serial.Receive()
@@ -57,7 +57,7 @@ Public Class FTComm
     Public Function ReadSettings() As Byte() Implements IComm.ReadSettings
         buffer.Clear()
         buffer.AddRange(FTComm.Header)
-        buffer.AddRange(New Byte() {1, 2, 3})
+        buffer.AddRange(New Byte() {1, FunctionCode.Read, 3})
         Dim packet As New Packet(buffer.ToArray)
         serial.Send(packet)
         Dim response As Packet = serial.Receive()
@@ -71,12 +71,12 @@ Public Class FTComm
         ' Length counts the function code plus the settings, so more than 254 settings bytes
         ' cannot fit the one length byte.
         buffer.Add(settings.Count + 1) 'length
-        buffer.Add(3) 'function code
+        buffer.Add(FunctionCode.Write) 'function code
         buffer.AddRange(settings)
         Dim checksum As Byte = Nothing
         ' The sum starts at the length byte and leaves out the header, matching
         ' Packet.CalculateChecksum.
-        For i As Integer = 4 To buffer.Count - 1
+        For i As Integer = FTComm.Header.Length To buffer.Count - 1
             checksum += buffer(i)
         Next
         buffer.Add(checksum) 'checksum
@@ -99,7 +99,7 @@ Public Class FTComm
         Get
             buffer.Clear()
             buffer.AddRange(FTComm.Header)
-            buffer.AddRange(New Byte() {1, 4, 5})
+            buffer.AddRange(New Byte() {1, FunctionCode.Version, 5})
             Dim packet As New Packet(buffer.ToArray)
             serial.Send(packet)
             Dim response As Packet = serial.Receive()

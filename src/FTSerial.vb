@@ -47,7 +47,7 @@ Friend Class FTSerial
         Dim b(511) As Byte, n As UInt32
         status = _ftdi.Read(b, b.Length, n)
         Dim buffer As New List(Of Byte)
-        For a As Integer = 0 To b.Length - 4
+        For a As Integer = 0 To b.Length - FTComm.Header.Length
             If b(a) = FTComm.Header(0) And b(a + 1) = FTComm.Header(1) And b(a + 2) = FTComm.Header(2) And b(a + 3) = FTComm.Header(3) Then
                 ' Copies the header, length byte, length-counted bytes and checksum, which is 4 +
                 ' length + 2 bytes. For length 1 that is 7.
