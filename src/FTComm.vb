@@ -1,5 +1,4 @@
 Imports System.Text
-Imports FTD2XX_NET
 ''' <summary>
 ''' Builds each request, sends it and reads one reply. Every call clears and reuses the same buffer,
 ''' so calls on one instance must not overlap.
@@ -73,7 +72,7 @@ Public Class FTComm
         buffer.Add(settings.Count + 1) 'length
         buffer.Add(FunctionCode.Write) 'function code
         buffer.AddRange(settings)
-        Dim checksum As Byte = Nothing
+        Dim checksum As Byte
         ' The sum starts at the length byte and leaves out the header, matching
         ' Packet.CalculateChecksum.
         For i As Integer = FTComm.Header.Length To buffer.Count - 1

@@ -7,7 +7,7 @@ Friend Class FTSerial
     Implements ISerial
 
 #Region "Properties"
-    Private _ftdi As New FTD2XX_NET.FTDI
+    Private _ftdi As New FTDI
     Private status As FTDI.FT_STATUS
 #End Region
 
@@ -18,7 +18,7 @@ Friend Class FTSerial
 #Region "Connection"
     Private Function IsConnected() As Boolean
         If _ftdi.IsOpen Then
-            Dim n As UInt32 = Nothing
+            Dim n As UInt32
             _ftdi.GetNumberOfDevices(n)
             If n > 0 Then Return True
         End If
@@ -29,7 +29,7 @@ Friend Class FTSerial
     ''' </summary>
     Private Sub Connect()
         If _ftdi.IsOpen Then _ftdi.Close()
-        Dim n As UInt32 = Nothing
+        Dim n As UInt32
         _ftdi.GetNumberOfDevices(n)
         If n < 1 Then Throw New Exception("No FTDI devices found.")
         status = _ftdi.OpenByIndex(0)

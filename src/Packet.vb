@@ -56,7 +56,7 @@ Public Class Packet
     ''' Byte sum from the length byte through the byte before the checksum, leaving out the header.
     ''' </summary>
     Public Function CalculateChecksum() As Byte
-        Dim b As Byte = Nothing
+        Dim b As Byte
         For i As Integer = 4 To _bytes.Length - 2
             b += _bytes(i)
         Next
